@@ -25,7 +25,8 @@ Public Class BiModbusRTU_M
     Private pendingUntil As Date
     Private waiting As Boolean
     Private reply() As Byte
-    Private reading As Boolean
+    Private reader As Thread
+    Private closing As Boolean
     Private resetAnnounced As Boolean
 
     Public Sub New()
@@ -118,12 +119,26 @@ Public Class BiModbusRTU_M
     ''' </summary>
     Private Sub StartReader()
         SyncLock gate
-            If reading Then Return
-            reading = True
+            If reader IsNot Nothing Then Return
+            reader = New Thread(AddressOf ReadLoop)
+            reader.IsBackground = True
+            reader.Start()
         End SyncLock
-        Dim reader As New Thread(AddressOf ReadLoop)
-        reader.IsBackground = True
-        reader.Start()
+    End Sub
+
+    ''' <summary>
+    ''' SerialPort.Close comes here too. It waits for the reader to end first, so that the reader
+    ''' never reads the descriptor number that the next port opened may be given.
+    ''' </summary>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Dim running As Thread
+        SyncLock gate
+            running = reader
+            closing = True
+        End SyncLock
+        If running IsNot Nothing AndAlso running IsNot Thread.CurrentThread Then running.Join()
+        closing = False
+        MyBase.Dispose(disposing)
     End Sub
 
     Private Sub ReadLoop()
@@ -131,25 +146,26 @@ Public Class BiModbusRTU_M
         Dim chunk(511) As Byte
         Do
             SyncLock gate
-                If Not IsOpen Then
-                    reading = False
+                If closing OrElse Not IsOpen Then
+                    reader = Nothing
                     Return
                 End If
             End SyncLock
-            Dim n As Integer = 0
             Try
-                n = Read(chunk, 0, chunk.Length)
+                Dim n As Integer = Read(chunk, 0, chunk.Length)
+                For i As Integer = 0 To n - 1
+                    buffer.Add(chunk(i))
+                Next i
+                Dim frame() As Byte = TakeFrame(buffer, PCAddress)
+                While frame IsNot Nothing
+                    Handle(frame)
+                    frame = TakeFrame(buffer, PCAddress)
+                End While
             Catch ex As TimeoutException
-            Catch ex As Exception When Not IsOpen
+            Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is InvalidOperationException
+                ' The port was closed under the reader or an answer; the check above decides.
+                Thread.Sleep(10)
             End Try
-            For i As Integer = 0 To n - 1
-                buffer.Add(chunk(i))
-            Next i
-            Dim frame() As Byte = TakeFrame(buffer, PCAddress)
-            While frame IsNot Nothing
-                Handle(frame)
-                frame = TakeFrame(buffer, PCAddress)
-            End While
         Loop
     End Sub
 

@@ -7,31 +7,39 @@ Imports System.Threading
 
 ''' <summary>
 ''' A pseudo-terminal pair from socat: the PC end for CANCtrlVI, and at the device end either the
-''' CAN device stand-in (its printed lines in Log) or the test itself as Peer.
+''' CAN device stand-in (its printed lines in Lines) or the test itself as Peer.
 ''' </summary>
 Public Class SerialLink
     Implements IDisposable
 
     Public ReadOnly PcPort As String
     Public ReadOnly DevicePort As String
+    Private ReadOnly folder As String
     Private ReadOnly log As New List(Of String)
     Private ReadOnly processes As New List(Of Process)
 
     Public Sub New(ByVal withDevice As Boolean)
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "canctrlvi-" & Guid.NewGuid().ToString("N"))
+        folder = Path.Combine(Path.GetTempPath(), "canctrlvi-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         DevicePort = Path.Combine(folder, "device")
         PcPort = Path.Combine(folder, "pc")
         Start("socat", String.Format("pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", DevicePort, PcPort))
-        WaitUntil(Function() File.Exists(DevicePort) AndAlso File.Exists(PcPort))
-        If withDevice Then
-            Dim device As Process = Start("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CANDevice.exe") & " " & DevicePort)
-            AddHandler device.OutputDataReceived, Sub(sender, e)
-                                                      If e.Data IsNot Nothing Then SyncLock log : log.Add(e.Data) : End SyncLock
-                                                  End Sub
-            device.BeginOutputReadLine()
-            WaitUntil(Function() Lines().Count > 0)
-        End If
+        Try
+            WaitUntil(Function() File.Exists(DevicePort) AndAlso File.Exists(PcPort))
+            If withDevice Then StartDevice()
+        Catch
+            Dispose()
+            Throw
+        End Try
+    End Sub
+
+    Private Sub StartDevice()
+        Dim device As Process = Start("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CANDevice.exe") & " " & DevicePort)
+        AddHandler device.OutputDataReceived, Sub(sender, e)
+                                                  If e.Data IsNot Nothing Then SyncLock log : log.Add(e.Data) : End SyncLock
+                                              End Sub
+        device.BeginOutputReadLine()
+        WaitUntil(Function() Lines().Count > 0)
     End Sub
 
     Private Function Start(ByVal file As String, ByVal arguments As String) As Process
@@ -60,6 +68,7 @@ Public Class SerialLink
         For Each p As Process In processes
             If Not p.HasExited Then p.Kill()
         Next p
+        Directory.Delete(folder, True)
     End Sub
 End Class
 
