@@ -23,6 +23,21 @@ Public Class ConfigurationTests
         Assert.Equal("1.0.0", can.GetFirmwareVersion())
     End Sub
 
+    ''' <summary>Out of range: a message, and the old value kept.</summary>
+    <Fact>
+    Public Sub OutOfRangeBusSettingsShowAMessageAndKeepTheOldValue()
+        Using screen As New Screen()
+            Dim can As New CANCtrlVI()
+            screen.Answer(Sub() can.BaudRate = 1000001)
+            screen.Answer(Sub() can.BaudRate = 24999)
+            screen.Answer(Sub() can.DeviceQTY = 0)
+            Assert.Equal(250000, can.BaudRate)
+            Assert.Equal(1, can.DeviceQTY)
+            can.BaudRate = 25000
+            Assert.Equal(25000, can.BaudRate)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub FiltersAndMasks()
         Dim can As New CANCtrlVI()
