@@ -1,7 +1,6 @@
 ' Stand-in for BiModbusRTU_M, the vendor's bidirectional Modbus RTU library, which can't be had.
 ' It holds only the members that CANCtrlVI calls. On its SerialPort the PC is master for its own
 ' requests to the device, and slave for the registers that the device writes to the PC.
-Imports System.Threading
 
 Public Enum Result
     NoError = 0

@@ -3,7 +3,6 @@
 ' named on its command line, holds the configuration registers, and loops each CAN frame it is sent
 ' back to the PC as received while CAN is on. There is no CAN bus and no watchdog timing behind it.
 ' It prints one line for each request it handles.
-Imports System.IO.Ports
 
 Module CANDevice
     ''' <summary>Firmware version index in EID bits 6..1: 20 reads as "3.0.2".</summary>

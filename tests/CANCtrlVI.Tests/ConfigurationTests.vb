@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Runtime.Serialization
-Imports System.Runtime.Serialization.Formatters.Binary
-
 ''' <summary>The jobs that need no device: the configuration held for it, and the hidden base members.</summary>
 Public Class ConfigurationTests
 

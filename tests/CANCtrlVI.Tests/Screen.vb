@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ''' <summary>
 ''' An X display from Xvfb, for the message boxes that the component shows, and a person's Return
 ''' key (xdotool) that closes each one.

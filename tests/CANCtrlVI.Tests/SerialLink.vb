@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.IO.Ports
-Imports System.Threading
-
 ' All tests in one row: the device tests time replies, and the machine has two cores.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -80,18 +76,19 @@ Public Class Peer
     Implements IDisposable
 
     Private ReadOnly port As SerialPort
+    Private ReadOnly reader As New Thread(AddressOf Acknowledge) With {.IsBackground = True}
+    Private closing As Boolean
 
     Public Sub New(ByVal link As SerialLink)
         port = New SerialPort(link.DevicePort, 3000000) With {.ReadTimeout = 20}
         port.Open()
-        Dim reader As New Thread(AddressOf Acknowledge) With {.IsBackground = True}
         reader.Start()
     End Sub
 
     Private Sub Acknowledge()
         Dim buffer As New List(Of Byte)
         Dim chunk(511) As Byte
-        While port.IsOpen
+        While Not closing
             Try
                 Dim n As Integer = port.Read(chunk, 0, chunk.Length)
                 buffer.AddRange(chunk.Take(n))
@@ -117,6 +114,9 @@ Public Class Peer
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' The reader ends first, so that it never reads a descriptor that a later port is given.
+        closing = True
+        reader.Join()
         port.Close()
     End Sub
 End Class
