@@ -151,15 +151,9 @@ Public Class BiModbusRTU_M
                 End If
             End SyncLock
             Try
-                Dim n As Integer = Read(chunk, 0, chunk.Length)
-                For i As Integer = 0 To n - 1
-                    buffer.Add(chunk(i))
-                Next i
-                Dim frame() As Byte = TakeFrame(buffer, PCAddress)
-                While frame IsNot Nothing
+                For Each frame() As Byte In Received(buffer, chunk, Read(chunk, 0, chunk.Length), PCAddress)
                     Handle(frame)
-                    frame = TakeFrame(buffer, PCAddress)
-                End While
+                Next frame
             Catch ex As TimeoutException
             Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is InvalidOperationException
                 ' The port was closed under the reader or an answer; the check above decides.

@@ -66,6 +66,18 @@ Friend Module RtuFrame
         Return regs
     End Function
 
+    ''' <summary>Adds the n bytes read to buffer and takes every whole frame from it.</summary>
+    Public Function Received(ByVal buffer As List(Of Byte), ByVal chunk() As Byte, ByVal n As Integer, ByVal own As Byte) As List(Of Byte())
+        buffer.AddRange(chunk.Take(n))
+        Dim frames As New List(Of Byte())
+        Dim frame() As Byte = TakeFrame(buffer, own)
+        While frame IsNot Nothing
+            frames.Add(frame)
+            frame = TakeFrame(buffer, own)
+        End While
+        Return frames
+    End Function
+
     ''' <summary>
     ''' Takes the next whole frame with a valid CRC from the bytes received, or returns Nothing until
     ''' one is complete. A frame addressed to own is a request, any other a reply. A byte that starts

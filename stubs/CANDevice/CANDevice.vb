@@ -29,15 +29,10 @@ Module CANDevice
                 n = port.Read(chunk, 0, chunk.Length)
             Catch ex As TimeoutException
             End Try
-            For i As Integer = 0 To n - 1
-                buffer.Add(chunk(i))
-            Next i
-            Dim frame() As Byte = TakeFrame(buffer, DeviceAddress)
-            While frame IsNot Nothing
+            For Each frame() As Byte In Received(buffer, chunk, n, DeviceAddress)
                 ' Frames at the PC's address are its replies to this device's pushes.
                 If frame(0) = DeviceAddress Then Handle(frame)
-                frame = TakeFrame(buffer, DeviceAddress)
-            End While
+            Next frame
         Loop
     End Sub
 

@@ -89,16 +89,14 @@ Public Class Peer
         Dim buffer As New List(Of Byte)
         Dim chunk(511) As Byte
         While Not closing
+            Dim n As Integer = 0
             Try
-                Dim n As Integer = port.Read(chunk, 0, chunk.Length)
-                buffer.AddRange(chunk.Take(n))
+                n = port.Read(chunk, 0, chunk.Length)
             Catch ex As Exception
             End Try
-            Dim frame() As Byte = TakeFrame(buffer, DeviceAddress)
-            While frame IsNot Nothing
+            For Each frame() As Byte In Received(buffer, chunk, n, DeviceAddress)
                 If frame(0) = DeviceAddress Then Send(Build(DeviceAddress, frame(1), frame.Skip(2).Take(4).ToArray()))
-                frame = TakeFrame(buffer, DeviceAddress)
-            End While
+            Next frame
         End While
     End Sub
 
