@@ -17,7 +17,7 @@ Public Class CANCtrlVI
     Dim Config_Regs(109) As Short
     ''' <summary>
     ''' Set by Close once the device accepts the close command, and cleared by the status handler on
-    ''' confirmation or by the reset check. Open waits while it is True.
+    ''' confirmation, by the reset check, or by Open after waiting up to a second while it is True.
     ''' </summary>
     Dim closeSignal As Boolean = False
     ''' <summary>
@@ -771,12 +771,15 @@ Public Class CANCtrlVI
         ' Open.
         If IamOpened = True Then Return True
 
-        ' Waits with no timeout until the status handler sees &HFF05 in the fourth status register
-        ' and clears closeSignal after a Close. The reset check above is the only other place that
-        ' clears it, and it runs before this loop, so the status handler must be able to run while
-        ' Open waits here.
-        While closeSignal = True
+        ' Waits, for one second at most, until the status handler sees &HFF05 in the fourth status
+        ' register and clears closeSignal after a Close. The status handler must be able to run
+        ' while Open waits here. Without that confirmation closeSignal is cleared here, and the
+        ' full configuration below opens the device again.
+        Dim closeDeadline As Date = Date.Now.AddSeconds(1)
+        While System.Threading.Volatile.Read(closeSignal) = True AndAlso Date.Now < closeDeadline
+            System.Threading.Thread.Sleep(1)
         End While
+        closeSignal = False
 
         ' Remembered so that a failed Open closes the port only if this call opened it. After
         ' success the port stays open either way.
@@ -2698,12 +2701,12 @@ Public Class CANCtrlVI
     ''' watchdog array, because the register conversion indexes them by those counts.
     ''' </summary>
     Public Sub Load(ByVal FileName As String)
-        Dim istream As New FileStream(FileName, FileMode.Open)
-        Dim b As New BinaryFormatter
-        ' The binder turns any type name other than ConfigTag into an exception.
-        b.Binder = New ConfigTagBinder
-        Config = CType(b.Deserialize(istream), ConfigTag)
-        istream.Close()
+        Using istream As New FileStream(FileName, FileMode.Open)
+            Dim b As New BinaryFormatter
+            ' The binder turns any type name other than ConfigTag into an exception.
+            b.Binder = New ConfigTagBinder
+            Config = CType(b.Deserialize(istream), ConfigTag)
+        End Using
     End Sub
     Public Sub Save(ByVal FileName As String)
         ' FileMode.Create overwrites an existing file.

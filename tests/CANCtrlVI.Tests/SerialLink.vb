@@ -78,6 +78,8 @@ Public Class Peer
     Private ReadOnly port As SerialPort
     Private ReadOnly reader As New Thread(AddressOf Acknowledge) With {.IsBackground = True}
     Private closing As Boolean
+    ''' <summary>Registers pushed to the PC just before the next acknowledgement, then cleared.</summary>
+    Public BeforeNextAck As Short()
 
     Public Sub New(ByVal link As SerialLink)
         port = New SerialPort(link.DevicePort, 3000000) With {.ReadTimeout = 20}
@@ -95,7 +97,9 @@ Public Class Peer
             Catch ex As Exception
             End Try
             For Each frame() As Byte In Received(buffer, chunk, n, DeviceAddress)
-                If frame(0) = DeviceAddress Then Send(Build(DeviceAddress, frame(1), frame.Skip(2).Take(4).ToArray()))
+                If frame(0) <> DeviceAddress Then Continue For
+                If BeforeNextAck IsNot Nothing Then Push(BeforeNextAck) : BeforeNextAck = Nothing
+                Send(Build(DeviceAddress, frame(1), frame.Skip(2).Take(4).ToArray()))
             Next frame
         End While
     End Sub
