@@ -49,7 +49,7 @@ Public Class CANCtrlVI
         For i As Integer = 0 To 15
             Config.Filter(i) = 0
             If Not (i = 0 OrElse i = 1) Then
-                Config.Filter(i) = Config.Filter(i) Or &H80000000UI
+                Config.Filter(i) = Config.Filter(i) Or CAN_ID_Feature.Disabled
             End If
         Next i
         Config.Filter(1) = Config.Filter(1) Or &H40000000UI
@@ -296,10 +296,8 @@ Public Class CANCtrlVI
     <System.ComponentModel.Description("Enable Rx Watchdog0")> _
     Public Property RxWatchdog0Enable() As Boolean
         Get
-            ' Bit 31 of a watchdog ID is a disable flag, so a set bit reads as False. The literal
-            ' &H80000000 is the Integer -2147483648, but widened against the UInt32 it still tests
-            ' only bit 31.
-            If Config.RxWatchdog_CAN_ID(0) And &H80000000 Then
+            ' Bit 31 of a watchdog ID is a disable flag, so a set bit reads as False.
+            If Config.RxWatchdog_CAN_ID(0) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -310,7 +308,7 @@ Public Class CANCtrlVI
                 ' Changing bit 31 leaves the ID, extended and sync bits as they are.
                 Config.RxWatchdog_CAN_ID(0) = Config.RxWatchdog_CAN_ID(0) And &H7FFFFFFF
             Else
-                Config.RxWatchdog_CAN_ID(0) = Config.RxWatchdog_CAN_ID(0) Or &H80000000UI
+                Config.RxWatchdog_CAN_ID(0) = Config.RxWatchdog_CAN_ID(0) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
@@ -320,7 +318,7 @@ Public Class CANCtrlVI
     <System.ComponentModel.Description("Enable Rx Watchdog1")> _
     Public Property RxWatchdog1Enable() As Boolean
         Get
-            If Config.RxWatchdog_CAN_ID(1) And &H80000000 Then
+            If Config.RxWatchdog_CAN_ID(1) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -330,14 +328,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.RxWatchdog_CAN_ID(1) = Config.RxWatchdog_CAN_ID(1) And &H7FFFFFFF
             Else
-                Config.RxWatchdog_CAN_ID(1) = Config.RxWatchdog_CAN_ID(1) Or &H80000000UI
+                Config.RxWatchdog_CAN_ID(1) = Config.RxWatchdog_CAN_ID(1) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Rx Watchdog2")> _
     Public Property RxWatchdog2Enable() As Boolean
         Get
-            If Config.RxWatchdog_CAN_ID(2) And &H80000000 Then
+            If Config.RxWatchdog_CAN_ID(2) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -347,14 +345,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.RxWatchdog_CAN_ID(2) = Config.RxWatchdog_CAN_ID(2) And &H7FFFFFFF
             Else
-                Config.RxWatchdog_CAN_ID(2) = Config.RxWatchdog_CAN_ID(2) Or &H80000000UI
+                Config.RxWatchdog_CAN_ID(2) = Config.RxWatchdog_CAN_ID(2) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Rx Watchdog3")> _
     Public Property RxWatchdog3Enable() As Boolean
         Get
-            If Config.RxWatchdog_CAN_ID(3) And &H80000000 Then
+            If Config.RxWatchdog_CAN_ID(3) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -364,14 +362,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.RxWatchdog_CAN_ID(3) = Config.RxWatchdog_CAN_ID(3) And &H7FFFFFFF
             Else
-                Config.RxWatchdog_CAN_ID(3) = Config.RxWatchdog_CAN_ID(3) Or &H80000000UI
+                Config.RxWatchdog_CAN_ID(3) = Config.RxWatchdog_CAN_ID(3) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Rx Watchdog4")> _
     Public Property RxWatchdog4Enable() As Boolean
         Get
-            If Config.RxWatchdog_CAN_ID(4) And &H80000000 Then
+            If Config.RxWatchdog_CAN_ID(4) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -381,14 +379,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.RxWatchdog_CAN_ID(4) = Config.RxWatchdog_CAN_ID(4) And &H7FFFFFFF
             Else
-                Config.RxWatchdog_CAN_ID(4) = Config.RxWatchdog_CAN_ID(4) Or &H80000000UI
+                Config.RxWatchdog_CAN_ID(4) = Config.RxWatchdog_CAN_ID(4) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Rx Watchdog5")> _
     Public Property RxWatchdog5Enable() As Boolean
         Get
-            If Config.RxWatchdog_CAN_ID(5) And &H80000000 Then
+            If Config.RxWatchdog_CAN_ID(5) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -398,14 +396,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.RxWatchdog_CAN_ID(5) = Config.RxWatchdog_CAN_ID(5) And &H7FFFFFFF
             Else
-                Config.RxWatchdog_CAN_ID(5) = Config.RxWatchdog_CAN_ID(5) Or &H80000000UI
+                Config.RxWatchdog_CAN_ID(5) = Config.RxWatchdog_CAN_ID(5) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Rx Watchdog6")> _
     Public Property RxWatchdog6Enable() As Boolean
         Get
-            If Config.RxWatchdog_CAN_ID(6) And &H80000000 Then
+            If Config.RxWatchdog_CAN_ID(6) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -415,14 +413,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.RxWatchdog_CAN_ID(6) = Config.RxWatchdog_CAN_ID(6) And &H7FFFFFFF
             Else
-                Config.RxWatchdog_CAN_ID(6) = Config.RxWatchdog_CAN_ID(6) Or &H80000000UI
+                Config.RxWatchdog_CAN_ID(6) = Config.RxWatchdog_CAN_ID(6) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Rx Watchdog7")> _
     Public Property RxWatchdog7Enable() As Boolean
         Get
-            If Config.RxWatchdog_CAN_ID(7) And &H80000000 Then
+            If Config.RxWatchdog_CAN_ID(7) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -432,7 +430,7 @@ Public Class CANCtrlVI
             If value Then
                 Config.RxWatchdog_CAN_ID(7) = Config.RxWatchdog_CAN_ID(7) And &H7FFFFFFF
             Else
-                Config.RxWatchdog_CAN_ID(7) = Config.RxWatchdog_CAN_ID(7) Or &H80000000UI
+                Config.RxWatchdog_CAN_ID(7) = Config.RxWatchdog_CAN_ID(7) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
@@ -441,7 +439,7 @@ Public Class CANCtrlVI
     <System.ComponentModel.Description("Enable Tx Watchdog0")> _
     Public Property TxWatchdog0Enable() As Boolean
         Get
-            If Config.TxWatchdog_CAN_ID(0) And &H80000000 Then
+            If Config.TxWatchdog_CAN_ID(0) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -451,14 +449,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.TxWatchdog_CAN_ID(0) = Config.TxWatchdog_CAN_ID(0) And &H7FFFFFFF
             Else
-                Config.TxWatchdog_CAN_ID(0) = Config.TxWatchdog_CAN_ID(0) Or &H80000000UI
+                Config.TxWatchdog_CAN_ID(0) = Config.TxWatchdog_CAN_ID(0) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Tx Watchdog1")> _
     Public Property TxWatchdog1Enable() As Boolean
         Get
-            If Config.TxWatchdog_CAN_ID(1) And &H80000000 Then
+            If Config.TxWatchdog_CAN_ID(1) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -468,14 +466,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.TxWatchdog_CAN_ID(1) = Config.TxWatchdog_CAN_ID(1) And &H7FFFFFFF
             Else
-                Config.TxWatchdog_CAN_ID(1) = Config.TxWatchdog_CAN_ID(1) Or &H80000000UI
+                Config.TxWatchdog_CAN_ID(1) = Config.TxWatchdog_CAN_ID(1) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Tx Watchdog2")> _
     Public Property TxWatchdog2Enable() As Boolean
         Get
-            If Config.TxWatchdog_CAN_ID(2) And &H80000000 Then
+            If Config.TxWatchdog_CAN_ID(2) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -485,14 +483,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.TxWatchdog_CAN_ID(2) = Config.TxWatchdog_CAN_ID(2) And &H7FFFFFFF
             Else
-                Config.TxWatchdog_CAN_ID(2) = Config.TxWatchdog_CAN_ID(2) Or &H80000000UI
+                Config.TxWatchdog_CAN_ID(2) = Config.TxWatchdog_CAN_ID(2) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Tx Watchdog3")> _
     Public Property TxWatchdog3Enable() As Boolean
         Get
-            If Config.TxWatchdog_CAN_ID(3) And &H80000000 Then
+            If Config.TxWatchdog_CAN_ID(3) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -502,14 +500,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.TxWatchdog_CAN_ID(3) = Config.TxWatchdog_CAN_ID(3) And &H7FFFFFFF
             Else
-                Config.TxWatchdog_CAN_ID(3) = Config.TxWatchdog_CAN_ID(3) Or &H80000000UI
+                Config.TxWatchdog_CAN_ID(3) = Config.TxWatchdog_CAN_ID(3) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Tx Watchdog4")> _
     Public Property TxWatchdog4Enable() As Boolean
         Get
-            If Config.TxWatchdog_CAN_ID(4) And &H80000000 Then
+            If Config.TxWatchdog_CAN_ID(4) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -519,14 +517,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.TxWatchdog_CAN_ID(4) = Config.TxWatchdog_CAN_ID(4) And &H7FFFFFFF
             Else
-                Config.TxWatchdog_CAN_ID(4) = Config.TxWatchdog_CAN_ID(4) Or &H80000000UI
+                Config.TxWatchdog_CAN_ID(4) = Config.TxWatchdog_CAN_ID(4) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Tx Watchdog5")> _
     Public Property TxWatchdog5Enable() As Boolean
         Get
-            If Config.TxWatchdog_CAN_ID(5) And &H80000000 Then
+            If Config.TxWatchdog_CAN_ID(5) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -536,14 +534,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.TxWatchdog_CAN_ID(5) = Config.TxWatchdog_CAN_ID(5) And &H7FFFFFFF
             Else
-                Config.TxWatchdog_CAN_ID(5) = Config.TxWatchdog_CAN_ID(5) Or &H80000000UI
+                Config.TxWatchdog_CAN_ID(5) = Config.TxWatchdog_CAN_ID(5) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Tx Watchdog6")> _
     Public Property TxWatchdog6Enable() As Boolean
         Get
-            If Config.TxWatchdog_CAN_ID(6) And &H80000000 Then
+            If Config.TxWatchdog_CAN_ID(6) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -553,14 +551,14 @@ Public Class CANCtrlVI
             If value Then
                 Config.TxWatchdog_CAN_ID(6) = Config.TxWatchdog_CAN_ID(6) And &H7FFFFFFF
             Else
-                Config.TxWatchdog_CAN_ID(6) = Config.TxWatchdog_CAN_ID(6) Or &H80000000UI
+                Config.TxWatchdog_CAN_ID(6) = Config.TxWatchdog_CAN_ID(6) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
     <System.ComponentModel.Description("Enable Tx Watchdog7")> _
     Public Property TxWatchdog7Enable() As Boolean
         Get
-            If Config.TxWatchdog_CAN_ID(7) And &H80000000 Then
+            If Config.TxWatchdog_CAN_ID(7) And CAN_ID_Feature.Disabled Then
                 Return False
             Else
                 Return True
@@ -570,7 +568,7 @@ Public Class CANCtrlVI
             If value Then
                 Config.TxWatchdog_CAN_ID(7) = Config.TxWatchdog_CAN_ID(7) And &H7FFFFFFF
             Else
-                Config.TxWatchdog_CAN_ID(7) = Config.TxWatchdog_CAN_ID(7) Or &H80000000UI
+                Config.TxWatchdog_CAN_ID(7) = Config.TxWatchdog_CAN_ID(7) Or CAN_ID_Feature.Disabled
             End If
         End Set
     End Property
@@ -587,10 +585,10 @@ Public Class CANCtrlVI
                 ' Bit 30 marks an extended ID, shown as the low 29 bits plus "x"; otherwise only
                 ' the low 11 bits are shown. &H40012345 reads "12345x" and &H123 reads "123", with
                 ' lowercase digits.
-                If (Config.RxWatchdog_CAN_ID(i) And &H40000000UI) = &H40000000UI Then
-                    res(i) = Convert.ToString(Config.RxWatchdog_CAN_ID(i) And &H1FFFFFFFL, 16) + "x"
+                If (Config.RxWatchdog_CAN_ID(i) And CAN_ID_Feature.Mask4CANIDType) = CAN_ID_Type.Extended Then
+                    res(i) = Convert.ToString(Config.RxWatchdog_CAN_ID(i) And CAN_ID_Feature.Mask4Got29BitID, 16) + "x"
                 Else
-                    res(i) = Convert.ToString(Config.RxWatchdog_CAN_ID(i) And 2047, 16)
+                    res(i) = Convert.ToString(Config.RxWatchdog_CAN_ID(i) And CAN_ID_Feature.Mask4Got11BitID, 16)
                 End If
             Next i
             Return res
@@ -611,7 +609,7 @@ Public Class CANCtrlVI
                         ' &HE0000000 keeps bits 31..29 (disable, extended, sync), and bit 30 is
                         ' then set to mark the extended ID.
                         Config.RxWatchdog_CAN_ID(i) = (Config.RxWatchdog_CAN_ID(i) And &HE0000000L) Or v
-                        Config.RxWatchdog_CAN_ID(i) = (Config.RxWatchdog_CAN_ID(i) Or &H40000000UI)
+                        Config.RxWatchdog_CAN_ID(i) = (Config.RxWatchdog_CAN_ID(i) Or CAN_ID_Type.Extended)
                     Else
                         v = Convert.ToUInt32(value(i), 16)
                         ' &HA0000000 keeps the disable and sync bits and clears bit 30, marking a
@@ -637,10 +635,10 @@ Public Class CANCtrlVI
             Dim res(7) As String
             Dim i As Integer
             For i = 0 To 7
-                If (Config.TxWatchdog_CAN_ID(i) And &H40000000UI) = &H40000000UI Then
-                    res(i) = Convert.ToString(Config.TxWatchdog_CAN_ID(i) And &H1FFFFFFFL, 16) + "x"
+                If (Config.TxWatchdog_CAN_ID(i) And CAN_ID_Feature.Mask4CANIDType) = CAN_ID_Type.Extended Then
+                    res(i) = Convert.ToString(Config.TxWatchdog_CAN_ID(i) And CAN_ID_Feature.Mask4Got29BitID, 16) + "x"
                 Else
-                    res(i) = Convert.ToString(Config.TxWatchdog_CAN_ID(i) And 2047, 16)
+                    res(i) = Convert.ToString(Config.TxWatchdog_CAN_ID(i) And CAN_ID_Feature.Mask4Got11BitID, 16)
                 End If
             Next i
             Return res
@@ -657,7 +655,7 @@ Public Class CANCtrlVI
                         s1 = s1.Substring(0, s1.Length - 1)
                         v = Convert.ToUInt32(s1, 16)
                         Config.TxWatchdog_CAN_ID(i) = (Config.TxWatchdog_CAN_ID(i) And &HE0000000L) Or v
-                        Config.TxWatchdog_CAN_ID(i) = (Config.TxWatchdog_CAN_ID(i) Or &H40000000UI)
+                        Config.TxWatchdog_CAN_ID(i) = (Config.TxWatchdog_CAN_ID(i) Or CAN_ID_Type.Extended)
                     Else
                         v = Convert.ToUInt32(value(i), 16)
                         Config.TxWatchdog_CAN_ID(i) = (Config.TxWatchdog_CAN_ID(i) And &HA0000000L) Or v
@@ -1273,7 +1271,7 @@ Public Class CANCtrlVI
             Exit Sub
         End If
         ' Setting bit 31 disables the filter and keeps its value.
-        Config.Filter(FilterNo) = Config.Filter(FilterNo) Or &H80000000L
+        Config.Filter(FilterNo) = Config.Filter(FilterNo) Or CAN_ID_Feature.Disabled
     End Sub
 
     '''<summary> 
