@@ -2351,7 +2351,7 @@ Public Class CANCtrlVI
         If quantity Mod 8 = 0 Then
             Dim i As Integer
             FrameQty = quantity \ 8
-            Dim max_para(FrameQty - 1) As UInt32
+            Dim CANID_para(FrameQty - 1) As UInt32
             Dim temp As UInt32
             Dim remote_para(FrameQty - 1) As Boolean
             Dim Data_para(FrameQty - 1, 7) As Byte
@@ -2365,7 +2365,7 @@ Public Class CANCtrlVI
                 temp = IIf(registers(i * 8 + 0) < 0, &H10000 + registers(i * 8 + 0), registers(i * 8 + 0))
                 temp = temp << 16
                 temp += IIf(registers(i * 8 + 1) < 0, &H10000 + registers(i * 8 + 1), registers(i * 8 + 1))
-                max_para(i) = temp
+                CANID_para(i) = temp
                 ' The DLC is the low 4 bits, so 9..15 are reported as they are while at most 8
                 ' data bytes are unpacked.
                 DLC_B(i) = registers(i * 8 + 2) And 15
@@ -2398,9 +2398,9 @@ Public Class CANCtrlVI
                 temp = (temp << 11) + ((registers(i * 8 + 2) >> 4) And &H7FF)
                 Times_para(i) = temp
             Next i
-            RaiseEvent Receive_CANBUS_Frames(FrameQty, max_para, remote_para, DLC_B, Data_para, Times_para)
+            RaiseEvent Receive_CANBUS_Frames(FrameQty, CANID_para, remote_para, DLC_B, Data_para, Times_para)
         ElseIf address = 0 AndAlso quantity = 4 Then
-            Dim BusBERR_para As Byte
+            Dim Tx_Err_para As Byte
             Dim Device_Error_para As Byte
             Dim Rx_Err_para As Byte
             Dim BusOFF_para As Boolean
@@ -2410,7 +2410,7 @@ Public Class CANCtrlVI
             ' The high byte of the second register is passed as TxErrCount and its low byte as
             ' RxErrCount. The third register carries the per-device fault bits in its high byte
             ' and four flags in bits 0..3.
-            BusBERR_para = (registers(1) >> 8) And &HFFS
+            Tx_Err_para = (registers(1) >> 8) And &HFFS
             Rx_Err_para = registers(1) And &HFFS
             Device_Error_para = (registers(2) >> 8) And &HFFS
             BusOFF_para = IIf((registers(2) And 1) = 1, True, False)
@@ -2426,7 +2426,7 @@ Public Class CANCtrlVI
                 End If
             End If
             ' Raised for every status report, not only when a flag is set.
-            RaiseEvent Report_CANBUS_Error(Rx_Err_para, BusBERR_para, BusOFF_para, CANBUS_Rxd_Overflow_para, PC_Txd_Overflow_para, HW_Memory4CANRxd_Overflow_para, Device_Error_para)
+            RaiseEvent Report_CANBUS_Error(Rx_Err_para, Tx_Err_para, BusOFF_para, CANBUS_Rxd_Overflow_para, PC_Txd_Overflow_para, HW_Memory4CANRxd_Overflow_para, Device_Error_para)
         End If
     End Sub
 
