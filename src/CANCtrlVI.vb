@@ -2374,21 +2374,21 @@ Public Class CANCtrlVI
                 ' its Data row stays all zero.
                 If remote_para(i) Then DLC_B(i) = 0
                 If DLC_B(i) > 0 Then
-                    Data_para(i, 0) = CByte(registers(i * 8 + 3) And &HFFS)
+                    Data_para(i, 0) = registers(i * 8 + 3) And &HFFS
                     ' Shifting a negative Short fills with sign bits; the And &HFF keeps only the
                     ' high byte.
                     If DLC_B(i) > 1 Then Data_para(i, 1) = (registers(i * 8 + 3) >> 8) And &HFFS
                 End If
                 If DLC_B(i) > 2 Then
-                    Data_para(i, 2) = CByte(registers(i * 8 + 4) And &HFFS)
+                    Data_para(i, 2) = registers(i * 8 + 4) And &HFFS
                     If DLC_B(i) > 3 Then Data_para(i, 3) = (registers(i * 8 + 4) >> 8) And &HFFS
                 End If
                 If DLC_B(i) > 4 Then
-                    Data_para(i, 4) = CByte(registers(i * 8 + 5) And &HFFS)
+                    Data_para(i, 4) = registers(i * 8 + 5) And &HFFS
                     If DLC_B(i) > 5 Then Data_para(i, 5) = (registers(i * 8 + 5) >> 8) And &HFFS
                 End If
                 If DLC_B(i) > 6 Then
-                    Data_para(i, 6) = CByte(registers(i * 8 + 6) And &HFFS)
+                    Data_para(i, 6) = registers(i * 8 + 6) And &HFFS
                     If DLC_B(i) > 7 Then Data_para(i, 7) = (registers(i * 8 + 6) >> 8) And &HFFS
                 End If
                 temp = IIf(registers(i * 8 + 7) < 0, &H10000 + registers(i * 8 + 7), registers(i * 8 + 7))

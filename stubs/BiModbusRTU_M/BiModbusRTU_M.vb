@@ -48,7 +48,7 @@ Public Class BiModbusRTU_M
         Dim answer() As Byte = Request(Build(DeviceAddress, fc, Body(address, quantity)), True)
         Dim res As Result = Outcome(answer)
         If res = Result.NoError Then
-            Dim values() As Short = RtuFrame.Registers(answer, 3, Math.Min(CInt(quantity), answer(2) \ 2))
+            Dim values() As Short = RtuFrame.Registers(answer, 3, Math.Min(quantity, answer(2) \ 2))
             values.CopyTo(registers, 0)
         End If
         Return res
