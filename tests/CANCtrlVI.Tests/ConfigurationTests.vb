@@ -1,4 +1,4 @@
-''' <summary>The jobs that need no device: the configuration held for it, and the hidden base members.</summary>
+''' <summary>Tests of what needs no device: the configuration held for it, and the hidden base members.</summary>
 Public Class ConfigurationTests
 
     <Fact>
